@@ -266,7 +266,7 @@ Partial Public Class WindowSMTP
                 End If
             End If
 
-            resultValidationRule = ObjectValidationRule.Validate(textBoxRemitenteNombreCompleto.Text, textBoxRemitenteNombreCompleto.Text, textBoxRemitenteContraseña.Text, textBoxSmtpHost.Text, vpuerto)
+            resultValidationRule = ObjectValidationRule.Validate(textBoxRemitenteCuentaCorreo.Text, textBoxRemitenteNombreCompleto.Text, textBoxRemitenteContraseña.Text, textBoxSmtpHost.Text, vpuerto)
 
             If Not resultValidationRule.IsValid Then
 
