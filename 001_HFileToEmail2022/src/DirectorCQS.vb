@@ -69,7 +69,7 @@ Public Class DirectorCQS
 
 #Region "Propiedades"
 #Region "Properties ICommandSync"
-    Public Event CanExecuteChanged As EventHandler
+    Public Event CanExecuteChanged As EventHandler Implements ICommandSencilla.CanExecuteChanged
     Private campoCanExecuteAnterior As Boolean = True
 #End Region 'Properties ICommandSync
     ''' <summary>

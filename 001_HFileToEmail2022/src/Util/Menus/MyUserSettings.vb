@@ -97,11 +97,11 @@ Public Class MyUserSettings
     <System.Configuration.UserScopedSetting(),
      System.Configuration.DefaultSettingValueAttribute("Normal"),
      System.Configuration.SettingsDescription("Valor de la propiedad [WindowState] del formulario ")>
-    Public Property WindowState() As Windows.WindowState
+    Public Property WindowState() As System.Windows.WindowState
         Get
             Return CType(Me("WindowState"), System.Windows.WindowState)
         End Get
-        Set(ByVal value As Windows.WindowState)
+        Set(ByVal value As System.Windows.WindowState)
             Me("WindowState") = value
         End Set
     End Property
