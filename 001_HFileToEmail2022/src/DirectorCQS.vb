@@ -310,9 +310,7 @@ Public Class DirectorCQS
                 ' Replaces the empty list with the search result. This list feeds the preparer
                 ' below.
                 listaDeFicherosConRuta = miBusquedaVariable.ListaFicherosOfFileInfo
-                ' N with no precision uses the culture's default decimals, so 12 files may print
-                ' as "12.00".
-                elMensaje = $"Finalizada Búsqueda - Encontrados [{miBusquedaVariable.ListaFicherosOfFileInfo.Count,5:N}] ficheros."
+                elMensaje = $"Finalizada Búsqueda - Encontrados [{miBusquedaVariable.ListaFicherosOfFileInfo.Count,5:N0}] ficheros."
                 campoPorcentajeTareaRealizada = 0
                 campoPorcentajeValor100x100Trabajo = 100
                 If Me.Progress IsNot Nothing Then
@@ -463,7 +461,8 @@ Public Class DirectorCQS
             ' One Task per prepared file, all started back to back, so the messages go out
             ' concurrently through the same SMTP host object. The loop only launches them; nothing
             ' here waits.
-            ListadoDeTareas(elIndiceDos) = Task.Run(Sub() ListaDeHilos(elIndiceDos).EnviarElMensajeTaskAsync())
+            Dim elIndiceDelHilo As Integer = elIndiceDos
+            ListadoDeTareas(elIndiceDos) = Task.Run(Sub() ListaDeHilos(elIndiceDelHilo).EnviarElMensajeTaskAsync())
             elMensaje = $"Hilo - Lanzado [{elIndiceDos,5:N0}] -  {ListadoDeTareas(elIndiceDos).Status} - {ListaDeHilos(elIndiceDos).UnMensajeDeCorreo.CampoMailMessageEntidad.Subject} "
             ' Uses the zero-based launch index, so with 12 files the last launch reports 11 of 12.
             ' Full progress is reported only when the process finishes.

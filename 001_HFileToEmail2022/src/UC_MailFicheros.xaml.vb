@@ -470,8 +470,11 @@ Public Class UC_MailFicheros
     ''' </summary>
     Private Async Sub HacerTarea()
         Me.SetMensaje = "Iniciando la tarea"
+        ' A new run starts counting late progress reports again.
+        Me.semaforoTerminado = False
+        Me.contador = 0
         ' Each run gets its own source, replacing the one from the field initializer. The Finally
-        ' disposes it, so a Cancel after the run ends hits a disposed or missing source.
+        ' disposes it, so a Cancel after the run ends hits a disposed source.
         Me.sourceCancellationToken = New CancellationTokenSource()
         Dim token As CancellationToken = Me.sourceCancellationToken.Token
 
@@ -537,9 +540,10 @@ Public Class UC_MailFicheros
         Catch ex As Exception
             Me.Uc_InformaProcesoTask.ZTextoInformes = ex.ToString
         Finally
-            ' Disposing here and clearing the field ends any chance of cancelling this run later.
+            ' Disposing here ends any chance of cancelling this run later. The disposed source stays
+            ' in the field, so a later Cancel throws the ObjectDisposedException that
+            ' AccionButtonCancelar ignores.
             Me.sourceCancellationToken.Dispose()
-            Me.sourceCancellationToken = Nothing
             token = Nothing
             Me.semaforoTerminado = True
             Me.ControlBotonesAceptarCancelarTerminar.ZEstado = EstadoE.Inicial
@@ -625,11 +629,10 @@ Public Class UC_MailFicheros
 
                          Me.Uc_InformaProcesoTask.ZActualizaDatos(porcentaje)
 
-                         ' The counter only grows here and counts late reports, so the final
-                         ' message needs one more late report than TotalMensajesEnviados. For
-                         ' example, with 5 sent messages it appears on the sixth late report, when
-                         ' contador is 6.
-                         If contador > ObjDirectorSend.TotalMensajesEnviados Then
+                         ' Each sent message gives at most one late report, so the final message
+                         ' appears when the late reports reach TotalMensajesEnviados (the bar at
+                         ' 100 %). For example, with 5 sent messages it appears on the fifth.
+                         If contador >= ObjDirectorSend.TotalMensajesEnviados Then
                              ' Esperemos que sea ' ZProcesoTerminado
                              Me.Uc_InformaProcesoTask.ZActualizaDatosProcesoTerminado("¡¡ Ahora si que esta hecho!!")
                              Me.ControlBotonesAceptarCancelarTerminar.ZEstado = EstadoE.Inicial
