@@ -41,7 +41,7 @@ Public Class EmailTests
 
             Assert.Equal(12.5, smtp.GetDouble("WindowSMTP", "Left", 0))
             Assert.Equal(2525, ventana.GetInt32("LandavelSmtpHostEntidad", "SmtpNumeroPuerto", 587))
-            Assert.Equal(0, ventana.GetInt32("WindowSMTP", "WindowState", 0))
+            Assert.Equal(3, ventana.GetInt32("WindowSMTP", "WindowState", 3))
             Assert.True(smtp.GetBoolean("LandavelSmtpHostEntidad", "SmtpEnableSsl", True))
         End Using
     End Sub
