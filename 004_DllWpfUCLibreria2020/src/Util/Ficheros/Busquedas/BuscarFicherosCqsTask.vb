@@ -36,7 +36,7 @@ Namespace Util.Ficheros.Busquedas
         End Sub
 
         Private Sub Buscar(paramDirectorio As DirectoryInfo)
-            If Not DirectorioPermitido(paramDirectorio) OrElse Not paramDirectorio.Exists Then Return
+            If Not DirectorioPermitido(paramDirectorio) Then Return
 
             Dim ficheros As FileInfo() = paramDirectorio.GetFiles()
             campoPorcentajeTareaRealizada = 0
@@ -64,7 +64,8 @@ Namespace Util.Ficheros.Busquedas
 
         Private Function DirectorioPermitido(paramDirectorio As DirectoryInfo) As Boolean
             paramDirectorio.Refresh()
-            If Not paramDirectorio.Exists Then Return campoOpciones.PermitirDirectoriosQueNoExistenEnDisco
+            ' Un directorio que no existe no tiene ficheros que dar, lo permitan o no las opciones.
+            If Not paramDirectorio.Exists Then Return False
             If paramDirectorio.Parent Is Nothing AndAlso Not campoOpciones.PermitirDirectoriosRaizDeUnidades Then Return False
             If Not paramDirectorio.EnumerateFileSystemInfos().Any() AndAlso Not campoOpciones.PermitirDirectoriosVacios Then Return False
             If paramDirectorio.Attributes.HasFlag(FileAttributes.ReadOnly) AndAlso Not campoOpciones.PermitirDirectoriosReadOnly Then Return False
