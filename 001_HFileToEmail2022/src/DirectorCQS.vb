@@ -353,6 +353,23 @@ Public Class DirectorCQS
         '-----------------------------------------------------------------------------
         Using miPreparadorCQS As PreparadorCQS = New PreparadorCQS(listaDeFicherosConRuta, Me.SeEscribeElLog, paramProgress, paramTokenCancelacion)
             miPreparadorCQS.ExecuteTrabajo()
+            ' A cancel during the search or the preparation ends the run here, before any send.
+            If miPreparadorCQS.TaskStatus = System.Threading.Tasks.TaskStatus.Canceled Then
+                elMensaje = miPreparadorCQS.ResultadoValidacion.ErrorContent.ToString
+                campoPorcentajeTareaRealizada = 0
+                campoPorcentajeValor100x100Trabajo = 100
+                If Me.Progress IsNot Nothing Then
+                    ProcentajeEvent.Valor100Por100 = campoPorcentajeValor100x100Trabajo
+                    ProcentajeEvent.ValorParcial = campoPorcentajeTareaRealizada
+                    ProcentajeEvent.Identificador = elMensaje
+                    Me.Progress.Report(ProcentajeEvent)
+                End If
+                elLogSencillo.WriteEntryInfo(elMensaje)
+                Thread.Sleep(50)
+                Me.TaskStatus = System.Threading.Tasks.TaskStatus.Canceled
+                Me.IsBusy = (False)
+                Return miPreparadorCQS.ResultadoValidacion
+            End If
             ' From here on, the list holds the prepared copies in the preparer's output folder
             ' (split parts and compressed files), not the originals. It is refilled from that
             ' folder. All later counts and subjects refer to these copies, so the number sent can
