@@ -13,12 +13,15 @@ Public Class ZipTests
         Dim contenedor As FileInfo
         Using zip As New SaveFileToZip(fichero)
             zip.ExecuteTrabajo()
+            ' Comprimir otra vez en el mismo zip sustituye la entrada, no la duplica.
+            zip.ExecuteTrabajo()
             contenedor = zip.NombreFicheroDelContenedorZipFI
         End Using
         Assert.Equal(Path.Combine(carpeta.FullName, "setup.zip"), contenedor.FullName)
         contenedor.Refresh()
 
-        Using descompresor As New ZipFichero2021()
+        ' Otro programa tiene el zip abierto para leer: se descomprime igual.
+        Using descompresor As New ZipFichero2021(), lector As New FileStream(contenedor.FullName, FileMode.Open, FileAccess.Read, FileShare.Read)
             descompresor.Descomprimir(contenedor)
             Assert.Equal(contenido, File.ReadAllBytes(Path.Combine(carpeta.FullName, "setup", "setup.exe")))
             ' La carpeta del original ya tiene setup.exe: no se sobrescribe.

@@ -139,6 +139,9 @@ Public Class ZipFichero2021
                 paramNombreFicheroDentroDelContenedorZipString = paramNombreDeFicheroQueSeComprimeFI.Name
             End If
 
+            ' En un zip que ya existe, la entrada con el mismo nombre se sustituye, no se duplica
+            If ZipAqui.Mode = ZipArchiveMode.Update Then ZipAqui.GetEntry(paramNombreFicheroDentroDelContenedorZipString)?.Delete()
+
             ' A comprimir
             ZipFileExtensions.CreateEntryFromFile(ZipAqui, paramNombreDeFicheroQueSeComprimeFI.FullName, paramNombreFicheroDentroDelContenedorZipString, CompressionLevel.Fastest)
 
@@ -272,7 +275,7 @@ Public Class ZipFichero2021
             If (Not paramDirectorioParaDescomprimirFicheroZipDI.Exists) Then paramDirectorioParaDescomprimirFicheroZipDI.Create()
 
             ' Descomprime
-            Using ZipAquiDescompresion As ZipArchive = ZipFile.Open(paramNombreDeFicheroDelContenedorZipFI.FullName, ZipArchiveMode.Update)
+            Using ZipAquiDescompresion As ZipArchive = ZipFile.Open(paramNombreDeFicheroDelContenedorZipFI.FullName, ZipArchiveMode.Read)
 
                 ' Descomprime 
                 ZipFileExtensions.ExtractToDirectory(ZipAquiDescompresion, paramDirectorioParaDescomprimirFicheroZipDI.FullName)

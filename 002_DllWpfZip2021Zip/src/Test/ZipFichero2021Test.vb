@@ -103,7 +103,7 @@ Friend NotInheritable Class ZipFichero2021Test
             Try
                 ProbarLaClase.Descomprimir(ProbarLaClase.NombreFicheroDelContenedorZipFI, elDirectorioPruebas)
                 LaSalida.WriteLine("Descomprimiendo PROBLEMA - NO SE HA DISPARADO UN ERROR PREVISTO")
-            Catch ex As Exception
+            Catch ex As ZipDescomprimeFicheroException When ex.InnerException.GetType() Is GetType(IOException)
                 LaSalida.WriteLine("Descomprimiendo ERROR - PREVISTO, Debe ocurrir")
                 LaSalida.WriteLine(ex.Message)
             End Try
