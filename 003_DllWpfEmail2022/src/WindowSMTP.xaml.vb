@@ -131,7 +131,8 @@ Partial Public Class WindowSMTP
                 End If
 
                 objecIniFile.WriteValue(sNombreDeSeccion, "Topmost", Me.Topmost)
-                objecIniFile.WriteValue(sNombreDeSeccion, "WindowState", Me.WindowState.ToString())
+                ' Stored as its number, the way LeerDatosVentanaDeIni reads it back with GetInt32.
+                objecIniFile.WriteValue(sNombreDeSeccion, "WindowState", CInt(Me.WindowState))
 
                 ' Guardar los datos capturados si se aceptó el diálogo
                 If (Me.DialogResult = True) Then
@@ -141,8 +142,8 @@ Partial Public Class WindowSMTP
                     Using GuardarDatosSmtpGoogle As LandavelSmtpHostEntidad = LandavelSmtpHostEntidad.CreateNew()
                         ' Serializar el "memento" en el almacenamiento interno
                         GuardarDatosSmtpGoogle.FromVO(Me.ToVO)
-                        ' ToVO converts the port with CType, so empty or non-numeric text throws
-                        ' here. That exception is wrapped and rethrown from the Closing handler.
+                        ' ToVO turns an empty or non-numeric port into 0, which IsValid rejects,
+                        ' so the dialog opens again on the next send.
                         GuardarDatosSmtpGoogle.SaveMemento()
                     End Using
                 End If
@@ -329,6 +330,11 @@ Partial Public Class WindowSMTP
         Try
             ' Each test uses a new SmtpClient, so the handler is attached once per client.
             AddHandler smtp.SendCompleted, AddressOf SendCompletedCallback
+            ' Once the send has ended the client and the message are released.
+            AddHandler smtp.SendCompleted, Sub(remitente As Object, args As AsyncCompletedEventArgs)
+                                               mail.Dispose()
+                                               smtp.Dispose()
+                                           End Sub
             objectUserToken = "Mensaje de prueba para comprobar que la configuración del servidor SMTP es correcta"
             ' SendAsync returns once sending has started. The server's answer arrives in
             ' SendCompletedCallback, and the catch sees only SmtpException thrown while starting,
@@ -448,8 +454,8 @@ Partial Public Class WindowSMTP
 #Region "LandavelSmtpHostEntidad To VO / From VO"
 
     ''' <summary>
-    ''' Builds a new entity from the fields. The port and SSL conversions throw on text that is not
-    ''' an integer or not True/False.
+    ''' Builds a new entity from the fields. A port that is empty or not an integer becomes 0, as in
+    ''' BotonEnviarMasAceptarCanExecute. The SSL conversion throws on text that is not True/False.
     ''' </summary>
     Public Function ToVO() As LandavelSmtpHostEntidad
 
@@ -458,7 +464,9 @@ Partial Public Class WindowSMTP
         smtpHostEntidad.SmtpContraseñaDeAccesoAlHost = Me.textBoxRemitenteContraseña.Text
         smtpHostEntidad.NombreMasApellidos = Me.textBoxRemitenteNombreCompleto.Text
         smtpHostEntidad.SmtpNombreHost = Me.textBoxSmtpHost.Text
-        smtpHostEntidad.SmtpNumeroPuerto = CType(Me.textBoxSmtpPort.Text, Integer)
+        Dim vpuerto As Integer
+        Integer.TryParse(Me.textBoxSmtpPort.Text, vpuerto)
+        smtpHostEntidad.SmtpNumeroPuerto = vpuerto
         smtpHostEntidad.SmtpEnableSsl = CType(Me.ComboBoxSmtpEnableSsl.Text, Boolean)
 
         Return smtpHostEntidad

@@ -170,8 +170,8 @@ Namespace Email
 
 
     ''' <summary>
-    ''' Returns False only when an exception is caught. A cancelled run also returns True, so tell
-    ''' it apart by TaskStatus being Canceled.
+    ''' Returns False only when the send fails or an exception is caught. A cancelled run also
+    ''' returns True, so tell it apart by TaskStatus being Canceled.
     ''' </summary>
     Public Async Function EnviarElMensajeTaskAsync(paramHostSmtp As LandavelSmtpHost, paramUnMensajeDeCorreo As LandavelMensajeCorreo,
                                              paramProgress As IProgress(Of PorcentajeRealizadoEventArgs),
@@ -189,8 +189,8 @@ Namespace Email
         Try
           ' Cancellation is checked once, before sending. The token is not passed to
           ' SendMailAsync, so it has no effect once the send starts.
-          If (TokenCancelacion <> Nothing) Then
-            If (TokenCancelacion.IsCancellationRequested) Then
+          If (paramTokenCancelacion <> Nothing) Then
+            If (paramTokenCancelacion.IsCancellationRequested) Then
               TaskStatus = System.Threading.Tasks.TaskStatus.Canceled
               estrMensajeError = ComponerMensajeParaErrorContent(
               False,
@@ -199,11 +199,11 @@ Namespace Email
               Nothing,
               "Hilo Mensaje - Cancelado por el usuario | " + paramUnMensajeDeCorreo.CampoMailMessageEntidad.Subject)
               ResultadoValidacion = New ValidationResult(False, estrMensajeError)
-              If Progress IsNot Nothing Then
+              If paramProgress IsNot Nothing Then
                 ProcentajeEvent.Valor100Por100 = 0
                 ProcentajeEvent.ValorParcial = 0
                 ProcentajeEvent.Identificador = estrMensajeError
-                Progress.Report(ProcentajeEvent)
+                paramProgress.Report(ProcentajeEvent)
               End If
               ' This leaves only the inner Try. The Finally still runs and clears IsBusy.
               Exit Try
@@ -219,11 +219,11 @@ Namespace Email
           "Hilo Mensaje - Creado    | " + paramUnMensajeDeCorreo.CampoMailMessageEntidad.Subject)
           ' Valor100Por100 is the total and ValorParcial the part done: 100/0 when created, 100/50
           ' when launched, 100/100 when finished. A cancel reports 0/0.
-          If Progress IsNot Nothing Then
+          If paramProgress IsNot Nothing Then
             ProcentajeEvent.Valor100Por100 = 100
             ProcentajeEvent.ValorParcial = 0
             ProcentajeEvent.Identificador = estrMensajeError
-            Progress.Report(ProcentajeEvent)
+            paramProgress.Report(ProcentajeEvent)
           End If
 
 
@@ -232,16 +232,17 @@ Namespace Email
           "SendMailAsync Mensaje",
           Nothing,
           "Hilo Mensaje - Lanzado   | " + paramUnMensajeDeCorreo.CampoMailMessageEntidad.Subject)
-          If Progress IsNot Nothing Then
+          If paramProgress IsNot Nothing Then
             ProcentajeEvent.Valor100Por100 = 100
             ProcentajeEvent.ValorParcial = 50
             ProcentajeEvent.Identificador = estrMensajeError
-            Progress.Report(ProcentajeEvent)
+            paramProgress.Report(ProcentajeEvent)
           End If
 
           TaskStatus = System.Threading.Tasks.TaskStatus.Running
-          'Se envia el mensaje y se espera a que acabe.
-          Await paramHostSmtp.SendMailAsync(paramUnMensajeDeCorreo)
+          'Se envia el mensaje y se espera a que acabe. Un envío fallido sigue por el Catch.
+          Dim resultadoEnvio As ValidationResult = Await paramHostSmtp.SendMailAsync(paramUnMensajeDeCorreo)
+          If Not resultadoEnvio.IsValid Then Throw New System.Net.Mail.SmtpException(resultadoEnvio.ErrorContent.ToString)
 
           TaskStatus = System.Threading.Tasks.TaskStatus.RanToCompletion
           estrMensajeError = ComponerMensajeParaErrorContent(True,
@@ -250,11 +251,11 @@ Namespace Email
           Nothing,
           "Hilo Mensaje - Terminado | " + paramUnMensajeDeCorreo.CampoMailMessageEntidad.Subject)
           ResultadoValidacion = New ValidationResult(True, estrMensajeError)
-          If Progress IsNot Nothing Then
+          If paramProgress IsNot Nothing Then
             ProcentajeEvent.Valor100Por100 = 100
             ProcentajeEvent.ValorParcial = 100
             ProcentajeEvent.Identificador = estrMensajeError
-            Progress.Report(ProcentajeEvent)
+            paramProgress.Report(ProcentajeEvent)
           End If
           IsBusy = False
 
@@ -268,13 +269,13 @@ Namespace Email
           Nothing,
           "SendMailAsync - Error",
           ex.GetType.Name,
-          paramUnMensajeDeCorreo.CampoMailMessageEntidad.Subject + Environment.NewLine + ex.Message)
+          paramUnMensajeDeCorreo?.CampoMailMessageEntidad?.Subject + Environment.NewLine + ex.Message)
           ResultadoValidacion = New ValidationResult(False, estrMensajeError)
-          If Progress IsNot Nothing Then
+          If paramProgress IsNot Nothing Then
             ProcentajeEvent.Valor100Por100 = 100
             ProcentajeEvent.ValorParcial = 100
             ProcentajeEvent.Identificador = estrMensajeError
-            Progress.Report(ProcentajeEvent)
+            paramProgress.Report(ProcentajeEvent)
           End If
           bRet = False
           'NO LANZAMOS LA EXCEPCIÓN PARA QUE SIGA EL BUCLE EN LA METODO QUE NOS HA LLAMADO

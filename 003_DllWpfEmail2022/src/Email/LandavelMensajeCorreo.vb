@@ -43,8 +43,8 @@ Namespace Email
     ''' </summary>
     Public ReadOnly Property GetMailMessage As MailMessage
       Get
+        Dim aux As New MailMessage
         Try
-          Dim aux As New MailMessage
           'Destinatarios
           For Each addr As MailAddress In CampoMailMessageEntidad.To
             aux.To.Add(New MailAddress(addr.Address, addr.DisplayName))
@@ -86,6 +86,8 @@ Namespace Email
 
           Return aux
         Catch ex As Exception
+          ' The partly built message is disposed, closing the attachments already added.
+          aux.Dispose()
           ' Throw without an argument keeps the original stack trace.
           Throw
         End Try

@@ -90,40 +90,40 @@ Public Class LandavelSmtpHost
     Public Function SendMail(paramMensajeCorreo As LandavelMensajeCorreo) As ValidationResult
 
         ' Safe Default value
-        Dim myValidationResult As New ValidationResult(False, String.Format(" Espera - {0}", paramMensajeCorreo.GetMailMessage.Subject))
+        Dim myValidationResult As New ValidationResult(False, String.Format(" Espera - {0}", paramMensajeCorreo.CampoMailMessageEntidad.Subject))
 
         ' --
         Try
             ' ---
             ' Send the message
-            Dim mySmtpClient As New SmtpClient
             ' It's a Sync call. I'll whait until finished, here. (I could wait until 15" secs)
-            mySmtpClient = Me.GetSmtpClient
-            ' Send blocks the calling thread until the server answers or the client times out. A
-            ' new client is built from the entity on every call, so settings changed between sends
-            ' take effect on the next one. Any exception thrown inside the Try, including a
-            ' failure while building the client, is returned as result text with the subject.
-            ' Nothing is rethrown.
-            mySmtpClient.Send(paramMensajeCorreo.GetMailMessage)
+            Using mySmtpClient As SmtpClient = Me.GetSmtpClient, myMailMessage As MailMessage = paramMensajeCorreo.GetMailMessage
+                ' Send blocks the calling thread until the server answers or the client times out. A
+                ' new client is built from the entity on every call, so settings changed between sends
+                ' take effect on the next one. Any exception thrown inside the Try, including a
+                ' failure while building the client, is returned as a failed result with the subject.
+                ' Nothing is rethrown.
+                mySmtpClient.Send(myMailMessage)
+            End Using
 
             ' --
-            myValidationResult = New ValidationResult(True, String.Format(" Enviado - {0}", paramMensajeCorreo.GetMailMessage.Subject))
+            myValidationResult = New ValidationResult(True, String.Format(" Enviado - {0}", paramMensajeCorreo.CampoMailMessageEntidad.Subject))
 
         Catch ex As InvalidOperationException
             ' --
-            myValidationResult = New ValidationResult(True, String.Format(" Error - {0} - {1} ", ex.Message, paramMensajeCorreo.GetMailMessage.Subject))
+            myValidationResult = New ValidationResult(False, String.Format(" Error - {0} - {1} ", ex.Message, paramMensajeCorreo.CampoMailMessageEntidad.Subject))
 
         Catch ex As SmtpFailedRecipientsException
             ' --
-            myValidationResult = New ValidationResult(True, String.Format(" Error - {0} - {1} ", ex.Message, paramMensajeCorreo.GetMailMessage.Subject))
+            myValidationResult = New ValidationResult(False, String.Format(" Error - {0} - {1} ", ex.Message, paramMensajeCorreo.CampoMailMessageEntidad.Subject))
 
         Catch ex As SmtpException
             ' --
-            myValidationResult = New ValidationResult(True, String.Format(" Error - {0} - {1} ", ex.Message, paramMensajeCorreo.GetMailMessage.Subject))
+            myValidationResult = New ValidationResult(False, String.Format(" Error - {0} - {1} ", ex.Message, paramMensajeCorreo.CampoMailMessageEntidad.Subject))
 
         Catch ex As Exception
             ' --
-            myValidationResult = New ValidationResult(True, String.Format(" Error - {0} - {1} ", ex.Message, paramMensajeCorreo.GetMailMessage.Subject))
+            myValidationResult = New ValidationResult(False, String.Format(" Error - {0} - {1} ", ex.Message, paramMensajeCorreo.CampoMailMessageEntidad.Subject))
 
         End Try
         ' --
@@ -230,38 +230,38 @@ Public Class LandavelSmtpHost
     Public Async Function SendMailAsync(paramMensajeCorreo As LandavelMensajeCorreo) As Task(Of ValidationResult)
 
         ' Safe Default value
-        Dim myValidationResult As New ValidationResult(False, String.Format(" Espera - {0}", paramMensajeCorreo.GetMailMessage.Subject))
+        Dim myValidationResult As New ValidationResult(False, String.Format(" Espera - {0}", paramMensajeCorreo.CampoMailMessageEntidad.Subject))
 
         ' --
         Try
             ' ---
             ' Send the message
-            Dim mySmtpClient As New SmtpClient
             ' Does NOT block in the main thread
-            mySmtpClient = Me.GetSmtpClient
-            ' Await resumes on the captured context, so for a WPF caller the code after it runs
-            ' back on the UI thread. The catch blocks mirror SendMail, so both paths give callers
-            ' the same result text.
-            Await mySmtpClient.SendMailAsync(paramMensajeCorreo.GetMailMessage)
+            Using mySmtpClient As SmtpClient = Me.GetSmtpClient, myMailMessage As MailMessage = paramMensajeCorreo.GetMailMessage
+                ' Await resumes on the captured context, so for a WPF caller the code after it runs
+                ' back on the UI thread. The catch blocks mirror SendMail, so both paths give callers
+                ' the same result text.
+                Await mySmtpClient.SendMailAsync(myMailMessage)
+            End Using
 
             ' --
-            myValidationResult = New ValidationResult(True, String.Format(" Enviado - {0}", paramMensajeCorreo.GetMailMessage.Subject))
+            myValidationResult = New ValidationResult(True, String.Format(" Enviado - {0}", paramMensajeCorreo.CampoMailMessageEntidad.Subject))
 
         Catch ex As InvalidOperationException
             ' --
-            myValidationResult = New ValidationResult(True, String.Format(" Error - {0} - {1} ", ex.Message, paramMensajeCorreo.GetMailMessage.Subject))
+            myValidationResult = New ValidationResult(False, String.Format(" Error - {0} - {1} ", ex.Message, paramMensajeCorreo.CampoMailMessageEntidad.Subject))
 
         Catch ex As SmtpFailedRecipientsException
             ' --
-            myValidationResult = New ValidationResult(True, String.Format(" Error - {0} - {1} ", ex.Message, paramMensajeCorreo.GetMailMessage.Subject))
+            myValidationResult = New ValidationResult(False, String.Format(" Error - {0} - {1} ", ex.Message, paramMensajeCorreo.CampoMailMessageEntidad.Subject))
 
         Catch ex As SmtpException
             ' --
-            myValidationResult = New ValidationResult(True, String.Format(" Error - {0} - {1} ", ex.Message, paramMensajeCorreo.GetMailMessage.Subject))
+            myValidationResult = New ValidationResult(False, String.Format(" Error - {0} - {1} ", ex.Message, paramMensajeCorreo.CampoMailMessageEntidad.Subject))
 
         Catch ex As Exception
             ' --
-            myValidationResult = New ValidationResult(True, String.Format(" Error - {0} - {1} ", ex.Message, paramMensajeCorreo.GetMailMessage.Subject))
+            myValidationResult = New ValidationResult(False, String.Format(" Error - {0} - {1} ", ex.Message, paramMensajeCorreo.CampoMailMessageEntidad.Subject))
 
         End Try
         ' --
