@@ -340,7 +340,7 @@ Public Class DirectorCQS
             Thread.Sleep(50)
             Dim ValidacionFalsa As System.Windows.Controls.ValidationResult = New ValidationResult(False, elMensaje)
             Me.TaskStatus = System.Threading.Tasks.TaskStatus.Faulted
-            Me.IsBusy = (True)
+            Me.IsBusy = (False)
             Return ValidacionFalsa
         End If
 
@@ -395,7 +395,7 @@ Public Class DirectorCQS
                 Thread.Sleep(50)
                 Dim ValidacionFalsa As System.Windows.Controls.ValidationResult = New ValidationResult(False, elMensaje)
                 Me.TaskStatus = System.Threading.Tasks.TaskStatus.Faulted
-                Me.IsBusy = (True)
+                Me.IsBusy = (False)
                 Return ValidacionFalsa
             End If
         End Using
@@ -477,9 +477,9 @@ Public Class DirectorCQS
         For elIndiceDos As Integer = ListaDeHilos.GetLowerBound(0) To ListaDeHilos.GetUpperBound(0)
             ' One Task per prepared file, all started back to back, so the messages go out
             ' concurrently through the same SMTP host object. The loop only launches them; nothing
-            ' here waits.
+            ' here waits. Each Task ends when its message has been sent or has failed.
             Dim elIndiceDelHilo As Integer = elIndiceDos
-            ListadoDeTareas(elIndiceDos) = Task.Run(Sub() ListaDeHilos(elIndiceDelHilo).EnviarElMensajeTaskAsync())
+            ListadoDeTareas(elIndiceDos) = Task.Run(Function() ListaDeHilos(elIndiceDelHilo).EnviarElMensajeTaskAsync())
             elMensaje = $"Hilo - Lanzado [{elIndiceDos,5:N0}] -  {ListadoDeTareas(elIndiceDos).Status} - {ListaDeHilos(elIndiceDos).UnMensajeDeCorreo.CampoMailMessageEntidad.Subject} "
             ' Uses the zero-based launch index, so with 12 files the last launch reports 11 of 12.
             ' Full progress is reported only when the process finishes.

@@ -221,7 +221,7 @@ Public Class PreparadorCQS
         'Progres Uno es a 0%
         campoPorcentajeTareaRealizada = 0
         ' Progress total is two units per input file, one for each step; e.g. 5 files give 10
-        ' units.
+        ' units. Step two sets it again from the files it finds in ParaEnviar.
         campoPorcentajeValor100x100Trabajo = paramListaInicialFicheros.Count * 2
 
         Try
@@ -346,6 +346,9 @@ Public Class PreparadorCQS
             Next
 
             'Segundo PASo
+            ' Step two goes on from step one's count, over the files in ParaEnviar, so the total is
+            ' set again from them; split parts can make them more than the input files.
+            campoPorcentajeValor100x100Trabajo = campoPorcentajeTareaRealizada + eficherosAEnviar.Count
             ' Comprimir la información de los directorios que estan para comprimir
             For Each ficheroOrigen As FileInfo In eficherosAEnviar
                 'Compruebo si se ha pedido cancelar
@@ -361,7 +364,7 @@ Public Class PreparadorCQS
                 mensajeProgress = MyBase.ComponerMensajeParaErrorContent(True, Nothing, Nothing, Nothing, $"Paso Dos - Comprobando si se comprime el fichero [{ficheroOrigen.Name}]")
                 campoPorcentajeTareaRealizada += 1
                 If MyBase.Progress IsNot Nothing Then
-                    ProcentajeEvent.Valor100Por100 = eficherosAEnviar.Count
+                    ProcentajeEvent.Valor100Por100 = campoPorcentajeValor100x100Trabajo
                     ProcentajeEvent.ValorParcial = campoPorcentajeTareaRealizada
                     ProcentajeEvent.Identificador = mensajeProgress
                     MyBase.Progress.Report(ProcentajeEvent)
@@ -446,6 +449,7 @@ Public Class PreparadorCQS
             ResultadoTexto = miStringBuilder.ToString()
 
             ResultadoValidacion = New ValidationResult(ResultadoCorrectoOk, ResultadoTexto)
+            Me.TaskStatus = TaskStatus.RanToCompletion
         Catch ex As Exception
             miStringBuilder.WriteLine("ERROR")
             miStringBuilder.WriteLine(ex.Message)
@@ -547,7 +551,9 @@ Public Class PreparadorCQS
         HacerElTrabajo(ListaInicialFicheros,
                        DirectorioInicialDI,
                        DirectorioParaEnviarDI,
-                       SeEscribeElLog)
+                       SeEscribeElLog,
+                       Progress,
+                       TokenCancelacion)
 
     End Sub
 

@@ -340,9 +340,14 @@ Public Class UC_MailFicheros
 
             Else
                 ' Comprobamos que el directorio tenga ficheros
-                Dim di As New DirectoryInfo(Me.UCFolderEntry.ZText)
-                ' Si Tiene mas de un fichero , damos por bueno
-                numeroFicheros = If(di.Exists, di.EnumerateFiles.Count, 0)
+                Try
+                    Dim di As New DirectoryInfo(Me.UCFolderEntry.ZText)
+                    ' Si Tiene mas de un fichero , damos por bueno
+                    numeroFicheros = If(di.Exists, di.EnumerateFiles.Count, 0)
+                Catch ex As Exception
+                    ' Una ruta no válida o una carpeta que no se puede leer cuenta como sin ficheros
+                    numeroFicheros = 0
+                End Try
                 ' EnumerateFiles counts only top-level files. A folder that does not exist counts
                 ' as 0, which avoids the exception that enumerating it would throw.
                 If numeroFicheros = 0 Then
@@ -610,7 +615,8 @@ Public Class UC_MailFicheros
                      If semaforoTerminado Then
                          ' ¿Cuantos mensajes se han enviado ?
 
-                         Me.ControlBotonesAceptarCancelarTerminar.ZEstado = EstadoE.EjecutandoProceso
+                         ' The run has ended, so the buttons stay as its Finally left them.
+                         Me.ControlBotonesAceptarCancelarTerminar.ZEstado = EstadoE.Inicial
 
                          '########
                          ' PROGRESS BAR

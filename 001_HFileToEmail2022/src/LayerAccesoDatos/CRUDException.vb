@@ -19,7 +19,7 @@ Public Class CRUDException
     End Sub
 
     Sub New(ByVal innerException As Exception)
-        MyBase.New(innerException.Message, innerException)
+        MyBase.New(innerException?.Message, innerException)
         If innerException Is Nothing Then
             Throw New ArgumentException("Falta el objeto 'Exception' que contiene el error", innerException)
         End If

@@ -81,10 +81,10 @@ Public Class GetVersionInfo
         'Solo pongo fecha de Instalación sino tenemos el atributo,
         'Aunque con toda probabÌlidad nunca esté instalada la aplicación
         Dim fecha As DateTime = DateTime.Now
-        ' The executable's creation time is used, in UTC; if the file is missing, the local
-        ' current time remains.
+        ' The executable's creation time is used, in local time like the fallback; if the file
+        ' is missing, the local current time remains.
         If File.Exists(fi.FullName) Then
-            fecha = File.GetCreationTimeUtc(fi.FullName)
+            fecha = File.GetCreationTime(fi.FullName)
         End If
 
         ' The format pads each field to two digits, so month 3 prints as 03; the text ends with a

@@ -80,13 +80,13 @@ Public Class MyUserSettings
     End Property
 
     <System.Configuration.UserScopedSetting(),
-     System.Configuration.DefaultSettingValueAttribute("System.Windows.Media.Colors"),
+     System.Configuration.DefaultSettingValueAttribute("White"),
      System.Configuration.SettingsDescription("Valor de la propiedad [Background] del formulario ")>
-    Public Property WindowBackgroundColor() As System.Windows.Media.Colors
+    Public Property WindowBackgroundColor() As System.Windows.Media.Color
         Get
-            Return CType(Me("WindowBackgroundColor"), System.Windows.Media.Colors)
+            Return CType(Me("WindowBackgroundColor"), System.Windows.Media.Color)
         End Get
-        Set (ByVal value As System.Windows.Media.Colors)
+        Set (ByVal value As System.Windows.Media.Color)
             Me("WindowBackgroundColor") = value
         End Set
     End Property
