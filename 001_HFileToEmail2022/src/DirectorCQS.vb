@@ -502,8 +502,8 @@ Public Class DirectorCQS
             Task.WaitAll(ListadoDeTareas)
             For elIndiceTres As Integer = ListaDeHilos.GetLowerBound(0) To ListaDeHilos.GetUpperBound(0)
                 ' Runs only after WaitAll has returned, so every status logged here is a finished
-                ' state.
-                elMensaje = $"Hilo - Pendiente Finalizar [{elIndiceTres,5:N0}] - {ListadoDeTareas(elIndiceTres).Status} -  Completado {ListadoDeTareas(elIndiceTres).IsCompleted} - {ListaDeHilos(elIndiceTres).UnMensajeDeCorreo.CampoMailMessageEntidad.Subject} "
+                ' state, followed by the result of the send (" Enviado - …" or " Error - …").
+                elMensaje = $"Hilo - Pendiente Finalizar [{elIndiceTres,5:N0}] - {ListadoDeTareas(elIndiceTres).Status} -  Completado {ListadoDeTareas(elIndiceTres).IsCompleted} - {ListaDeHilos(elIndiceTres).UnMensajeDeCorreo.CampoMailMessageEntidad.Subject} - {ListaDeHilos(elIndiceTres).ResultadoValidacion.ErrorContent}"
                 campoPorcentajeTareaRealizada = elIndiceTres
                 campoPorcentajeValor100x100Trabajo = elTotalAEnviar
                 If Me.Progress IsNot Nothing Then
