@@ -35,8 +35,7 @@ Public Class DirectorCQS
     ''' class.
     ''' </summary>
     Public Shared Function CreateNew() As DirectorCQS
-        Dim elNuevoObjeto As DirectorCQS = New DirectorCQS()
-        Return elNuevoObjeto
+        Return New DirectorCQS()
     End Function
     ''' <summary>
     ''' Constructor con todas las propiedades a las que les damos un valor
@@ -338,10 +337,9 @@ Public Class DirectorCQS
             End If
             elLogSencillo.WriteEntryInfo(elMensaje)
             Thread.Sleep(50)
-            Dim ValidacionFalsa As System.Windows.Controls.ValidationResult = New ValidationResult(False, elMensaje)
             Me.TaskStatus = System.Threading.Tasks.TaskStatus.Faulted
             Me.IsBusy = (False)
-            Return ValidacionFalsa
+            Return New ValidationResult(False, elMensaje)
         End If
 
         '-----------------------------------------------------------------------------
@@ -393,10 +391,9 @@ Public Class DirectorCQS
                 End If
                 elLogSencillo.WriteEntryInfo(elMensaje)
                 Thread.Sleep(50)
-                Dim ValidacionFalsa As System.Windows.Controls.ValidationResult = New ValidationResult(False, elMensaje)
                 Me.TaskStatus = System.Threading.Tasks.TaskStatus.Faulted
                 Me.IsBusy = (False)
-                Return ValidacionFalsa
+                Return New ValidationResult(False, elMensaje)
             End If
         End Using
 

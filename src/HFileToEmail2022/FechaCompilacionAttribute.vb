@@ -11,7 +11,7 @@ Public Class FechaCompilacionAttribute
 
     Public Property FechaDeCompilacion() As DateTime
         Get
-            Return DirectCast(m_FechaDeCompilacion, DateTime)
+            Return m_FechaDeCompilacion
         End Get
         Set(ByVal value As DateTime)
             m_FechaDeCompilacion = value

@@ -569,7 +569,7 @@ Public Class UC_MailFicheros
             Me.Uc_InformaProcesoTask.ZSelectionStart = Me.Uc_InformaProcesoTask.ZText.Length
             Me.Uc_InformaProcesoTask.ZSelectionLength = 0
 
-            CType(Uc_InformaProcesoTask, UIElement).Focus()
+            Me.Uc_InformaProcesoTask.Focus()
 
         End Set
     End Property

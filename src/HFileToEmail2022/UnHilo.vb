@@ -10,8 +10,7 @@ Public Class UnHilo
     Protected Sub New()
     End Sub
     Public Shared Function CreateNew() As UnHilo
-        Dim result As New UnHilo()
-        Return result
+        Return New UnHilo()
     End Function
     Public Sub New(paramHostSmtp As LandavelSmtpHost, paramUnMensajeDeCorreo As LandavelMensajeCorreo)
         ' Nothing for a CancellationToken is the default token, which never signals cancellation.
@@ -28,7 +27,7 @@ Public Class UnHilo
         ResultadoValidacion = New System.Windows.Controls.ValidationResult(False, " Esperando " & paramUnMensajeDeCorreo.CampoMailMessageEntidad.Subject)
     End Sub
 
-#Region "A.2 TaskAsync"
+#Region "TaskAsync"
     'Región , es una opción de agrupación si se usa Code Map puede dar mucho juego
     Public Async Function EnviarElMensajeTaskAsync() As System.Threading.Tasks.Task(Of System.Windows.Controls.ValidationResult)
         ' Uses the current property values, so changes made after construction still apply.
@@ -74,8 +73,7 @@ Public Class UnHilo
 
             Thread.Sleep(50)
 
-        Catch exCaptured As Exception
-            Dim ex As System.Exception = exCaptured
+        Catch ex As Exception
             ' TaskStatus here is still Running. It becomes Faulted below.
             Dim identificador = ComponerMensajeParaErrorContent(False, Nothing, "Ejecutándose un Hilo", Nothing, $"Error en el hilo - {TaskStatus} - {paramUnMensajeDeCorreo.CampoMailMessageEntidad.Subject} - {ex.Message} ")
             campoPorcentajeTareaRealizada = 100

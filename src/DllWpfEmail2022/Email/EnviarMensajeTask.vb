@@ -36,8 +36,7 @@ Namespace Email
     End Sub
 
     Public Shared Function CreateNew() As EnviarMensajeTask
-      Dim esteObjetoEnviarMensajeTask As New EnviarMensajeTask
-      Return esteObjetoEnviarMensajeTask
+      Return New EnviarMensajeTask
     End Function
 
     ''' <summary>
