@@ -2,7 +2,6 @@ Option Strict On
 Option Explicit On
 Imports System.IO
 Imports System.IO.Compression
-Imports Wpf_UC_Libreria_2020
 
 ''' <summary>
 ''' Wraps one ZIP operation per call. The three properties describe only the last call that

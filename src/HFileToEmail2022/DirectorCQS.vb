@@ -1,13 +1,11 @@
 Imports System.IO
 Imports System.Reflection
 Imports System.Threading
-Imports Dll_Wpf_UC_Libreria_2020.Util.Fechas
 Imports Dll_Wpf_UC_Libreria_2020.Util.Interfaces
 Imports Dll_Wpf_UC_Libreria_2020.Util.Log
 Imports Dll_Wpf_UC_Libreria_2020.Util.Numeros
 Imports Dll_Wpf_UC_Libreria_2020.Util.Task
 Imports Dll_Wpf_UC_Libreria_2020.Util.Ficheros.Busquedas
-Imports Dll_Wpf_UC_Libreria_2020.Util.Textos
 Imports Dll_Wpf_Email_2022.Email
 Imports System.Windows.Controls
 

@@ -3,7 +3,6 @@ Imports System.Windows.Controls
 Imports Dll_Wpf_UC_Libreria_2020.Util
 Imports Dll_Wpf_UC_Libreria_2020.Util.Numeros
 Imports Dll_Wpf_UC_Libreria_2020.Util.Log
-Imports Dll_Wpf_UC_Libreria_2020.Util.Text
 Imports Dll_Wpf_UC_Libreria_2020.Util.Task
 Imports Dll_Wpf_UC_Libreria_2020.Util.Interfaces
 
