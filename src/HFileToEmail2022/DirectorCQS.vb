@@ -528,7 +528,7 @@ Public Class DirectorCQS
                 writer.WriteLine(textoLeeme)
                 '-
 
-                Dim limiteTamañoMbGordos As Integer = 8
+                Dim limiteTamañoMbGordos As Integer = PreparadorCQS.MEGAS
                 '-------
                 writer.WriteLine($" '----------------------------------------------------------------")
                 writer.WriteLine($" ' Informe de ficheros enviados por Email")
