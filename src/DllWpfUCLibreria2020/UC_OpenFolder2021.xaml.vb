@@ -10,32 +10,32 @@ Public Class UC_OpenFolder2021
 
     Private campoHayCambios As Boolean
 
-    Private Shared ReadOnly ZTextChangedEventArgs As RoutedEvent =
+    Private Shared ReadOnly ZTextChangedEvent As RoutedEvent =
         EventManager.RegisterRoutedEvent("ZTextChanged", RoutingStrategy.Bubble, GetType(TextChangedEventHandler), GetType(UC_OpenFolder2021))
 
     Public Custom Event ZTextChanged As TextChangedEventHandler
         AddHandler(ByVal value As TextChangedEventHandler)
-            Me.AddHandler(ZTextChangedEventArgs, value)
+            Me.AddHandler(ZTextChangedEvent, value)
         End AddHandler
 
         RemoveHandler(ByVal value As TextChangedEventHandler)
-            Me.RemoveHandler(ZTextChangedEventArgs, value)
+            Me.RemoveHandler(ZTextChangedEvent, value)
         End RemoveHandler
 
         RaiseEvent(ByVal sender As Object, ByVal e As TextChangedEventArgs)
         End RaiseEvent
     End Event
 
-    Private Shared ReadOnly ZValueChangedEventArgs As RoutedEvent =
+    Private Shared ReadOnly ZValueChangedEvent As RoutedEvent =
         EventManager.RegisterRoutedEvent("ZValueChanged", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(UC_OpenFolder2021))
 
     Public Custom Event ZValueChanged As RoutedEventHandler
         AddHandler(ByVal value As RoutedEventHandler)
-            Me.AddHandler(ZValueChangedEventArgs, value)
+            Me.AddHandler(ZValueChangedEvent, value)
         End AddHandler
 
         RemoveHandler(ByVal value As RoutedEventHandler)
-            Me.RemoveHandler(ZValueChangedEventArgs, value)
+            Me.RemoveHandler(ZValueChangedEvent, value)
         End RemoveHandler
 
         RaiseEvent(ByVal sender As Object, ByVal e As EventArgs)
@@ -44,7 +44,7 @@ Public Class UC_OpenFolder2021
 
     Protected Sub ZOnValueChanged()
         campoHayCambios = False
-        Me.RaiseEvent(New RoutedEventArgs(ZValueChangedEventArgs))
+        Me.RaiseEvent(New RoutedEventArgs(ZValueChangedEvent))
     End Sub
 
     Public Property ZText As String
@@ -58,7 +58,7 @@ Public Class UC_OpenFolder2021
 
     Private Sub TextBoxCarpeta_TextChanged(sender As Object, e As TextChangedEventArgs) Handles TextBoxCarpeta.TextChanged
         campoHayCambios = True
-        Me.RaiseEvent(New TextChangedEventArgs(ZTextChangedEventArgs, e.UndoAction, e.Changes))
+        Me.RaiseEvent(New TextChangedEventArgs(ZTextChangedEvent, e.UndoAction, e.Changes))
     End Sub
 
     Private Sub TextBoxCarpeta_LostFocus(sender As Object, e As RoutedEventArgs) Handles TextBoxCarpeta.LostFocus

@@ -12,48 +12,48 @@ Public Class UC_Wpf_BotonesAceptarCancelarTerminar
         EjecutandoProceso
     End Enum
 
-    Private Shared ReadOnly ZBotonAceptarPulsadoEventArgs As RoutedEvent =
+    Private Shared ReadOnly ZBotonAceptarPulsadoEvent As RoutedEvent =
         EventManager.RegisterRoutedEvent("ZBotonAceptarPulsado", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(UC_Wpf_BotonesAceptarCancelarTerminar))
 
     Public Custom Event ZBotonAceptarPulsado As RoutedEventHandler
         AddHandler(ByVal value As RoutedEventHandler)
-            Me.AddHandler(ZBotonAceptarPulsadoEventArgs, value)
+            Me.AddHandler(ZBotonAceptarPulsadoEvent, value)
         End AddHandler
 
         RemoveHandler(ByVal value As RoutedEventHandler)
-            Me.RemoveHandler(ZBotonAceptarPulsadoEventArgs, value)
+            Me.RemoveHandler(ZBotonAceptarPulsadoEvent, value)
         End RemoveHandler
 
         RaiseEvent(ByVal sender As Object, ByVal e As EventArgs)
         End RaiseEvent
     End Event
 
-    Private Shared ReadOnly ZBotonCancelarPulsadoEventArgs As RoutedEvent =
+    Private Shared ReadOnly ZBotonCancelarPulsadoEvent As RoutedEvent =
         EventManager.RegisterRoutedEvent("ZBotonCancelarPulsado", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(UC_Wpf_BotonesAceptarCancelarTerminar))
 
     Public Custom Event ZBotonCancelarPulsado As RoutedEventHandler
         AddHandler(ByVal value As RoutedEventHandler)
-            Me.AddHandler(ZBotonCancelarPulsadoEventArgs, value)
+            Me.AddHandler(ZBotonCancelarPulsadoEvent, value)
         End AddHandler
 
         RemoveHandler(ByVal value As RoutedEventHandler)
-            Me.RemoveHandler(ZBotonCancelarPulsadoEventArgs, value)
+            Me.RemoveHandler(ZBotonCancelarPulsadoEvent, value)
         End RemoveHandler
 
         RaiseEvent(ByVal sender As Object, ByVal e As EventArgs)
         End RaiseEvent
     End Event
 
-    Private Shared ReadOnly ZBotonClosePulsadoEventArgs As RoutedEvent =
+    Private Shared ReadOnly ZBotonClosePulsadoEvent As RoutedEvent =
         EventManager.RegisterRoutedEvent("ZBotonClosePulsado", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(UC_Wpf_BotonesAceptarCancelarTerminar))
 
     Public Custom Event ZBotonClosePulsado As RoutedEventHandler
         AddHandler(ByVal value As RoutedEventHandler)
-            Me.AddHandler(ZBotonClosePulsadoEventArgs, value)
+            Me.AddHandler(ZBotonClosePulsadoEvent, value)
         End AddHandler
 
         RemoveHandler(ByVal value As RoutedEventHandler)
-            Me.RemoveHandler(ZBotonClosePulsadoEventArgs, value)
+            Me.RemoveHandler(ZBotonClosePulsadoEvent, value)
         End RemoveHandler
 
         RaiseEvent(ByVal sender As Object, ByVal e As EventArgs)
@@ -81,15 +81,15 @@ Public Class UC_Wpf_BotonesAceptarCancelarTerminar
 
     Private Sub ButtonAceptar_Click(sender As Object, e As RoutedEventArgs) Handles ButtonAceptar.Click
         Me.ZEstado = EstadoE.EjecutandoProceso
-        Me.RaiseEvent(New RoutedEventArgs(ZBotonAceptarPulsadoEventArgs))
+        Me.RaiseEvent(New RoutedEventArgs(ZBotonAceptarPulsadoEvent))
     End Sub
 
     Private Sub ButtonCancelar_Click(sender As Object, e As RoutedEventArgs) Handles ButtonCancelar.Click
-        Me.RaiseEvent(New RoutedEventArgs(ZBotonCancelarPulsadoEventArgs))
+        Me.RaiseEvent(New RoutedEventArgs(ZBotonCancelarPulsadoEvent))
     End Sub
 
     Private Sub ButtonTerminar_Click(sender As Object, e As RoutedEventArgs) Handles ButtonTerminar.Click
-        Me.RaiseEvent(New RoutedEventArgs(ZBotonClosePulsadoEventArgs))
+        Me.RaiseEvent(New RoutedEventArgs(ZBotonClosePulsadoEvent))
     End Sub
 
 End Class

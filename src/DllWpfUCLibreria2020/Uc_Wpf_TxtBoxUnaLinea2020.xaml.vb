@@ -6,16 +6,16 @@ Imports System.Windows.Controls
 ''' </summary>
 Public Class Uc_Wpf_TxtBoxUnaLinea2020
 
-    Private Shared ReadOnly ZValueChangedEventArgs As RoutedEvent =
+    Private Shared ReadOnly ZValueChangedEvent As RoutedEvent =
         EventManager.RegisterRoutedEvent("ZValueChanged", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(Uc_Wpf_TxtBoxUnaLinea2020))
 
     Public Custom Event ZValueChanged As RoutedEventHandler
         AddHandler(ByVal value As RoutedEventHandler)
-            Me.AddHandler(ZValueChangedEventArgs, value)
+            Me.AddHandler(ZValueChangedEvent, value)
         End AddHandler
 
         RemoveHandler(ByVal value As RoutedEventHandler)
-            Me.RemoveHandler(ZValueChangedEventArgs, value)
+            Me.RemoveHandler(ZValueChangedEvent, value)
         End RemoveHandler
 
         RaiseEvent(ByVal sender As Object, ByVal e As EventArgs)
@@ -45,7 +45,7 @@ Public Class Uc_Wpf_TxtBoxUnaLinea2020
     End Sub
 
     Private Sub TextBoxUnaLinea_TextChanged(sender As Object, e As TextChangedEventArgs) Handles TextBoxUnaLinea.TextChanged
-        Me.RaiseEvent(New RoutedEventArgs(ZValueChangedEventArgs))
+        Me.RaiseEvent(New RoutedEventArgs(ZValueChangedEvent))
     End Sub
 
 End Class

@@ -32,7 +32,7 @@ Public Class UC_MailFicheros
     ' $Begin UserControl Events
     ' UserControl Eventos exteriores
 
-    Private Shared ReadOnly ZBotonAceptarPulsadoEventArgs As RoutedEvent =
+    Private Shared ReadOnly ZBotonAceptarPulsadoEvent As RoutedEvent =
         EventManager.RegisterRoutedEvent("ZBotonAceptarPulsado", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(UC_MailFicheros))
 
     ''' <summary>
@@ -41,11 +41,11 @@ Public Class UC_MailFicheros
     ''' </summary>
     Public Custom Event ZBotonAceptarPulsado As RoutedEventHandler
         AddHandler(ByVal value As RoutedEventHandler)
-            Me.AddHandler(ZBotonAceptarPulsadoEventArgs, value)
+            Me.AddHandler(ZBotonAceptarPulsadoEvent, value)
         End AddHandler
 
         RemoveHandler(ByVal value As RoutedEventHandler)
-            Me.RemoveHandler(ZBotonAceptarPulsadoEventArgs, value)
+            Me.RemoveHandler(ZBotonAceptarPulsadoEvent, value)
         End RemoveHandler
 
         RaiseEvent(ByVal sender As Object, ByVal e As EventArgs)
@@ -53,19 +53,19 @@ Public Class UC_MailFicheros
     End Event
 
     Protected Sub ZOnZBotonAceptarPulsado()
-        Me.RaiseEvent(New RoutedEventArgs(ZBotonAceptarPulsadoEventArgs))
+        Me.RaiseEvent(New RoutedEventArgs(ZBotonAceptarPulsadoEvent))
     End Sub
 
-    Private Shared ReadOnly ZBotonClosePulsadoEventArgs As RoutedEvent =
+    Private Shared ReadOnly ZBotonClosePulsadoEvent As RoutedEvent =
         EventManager.RegisterRoutedEvent("ZBotonClosePulsado", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(UC_MailFicheros))
 
     Public Custom Event ZBotonClosePulsado As RoutedEventHandler
         AddHandler(ByVal value As RoutedEventHandler)
-            Me.AddHandler(ZBotonClosePulsadoEventArgs, value)
+            Me.AddHandler(ZBotonClosePulsadoEvent, value)
         End AddHandler
 
         RemoveHandler(ByVal value As RoutedEventHandler)
-            Me.RemoveHandler(ZBotonClosePulsadoEventArgs, value)
+            Me.RemoveHandler(ZBotonClosePulsadoEvent, value)
         End RemoveHandler
 
         RaiseEvent(ByVal sender As Object, ByVal e As EventArgs)
@@ -73,19 +73,19 @@ Public Class UC_MailFicheros
     End Event
 
     Protected Sub ZOnBotonClosePulsado()
-        Me.RaiseEvent(New RoutedEventArgs(ZBotonClosePulsadoEventArgs))
+        Me.RaiseEvent(New RoutedEventArgs(ZBotonClosePulsadoEvent))
     End Sub
 
-    Private Shared ReadOnly ZBotonCancelarPulsadoEventArgs As RoutedEvent =
+    Private Shared ReadOnly ZBotonCancelarPulsadoEvent As RoutedEvent =
         EventManager.RegisterRoutedEvent("ZBotonCancelarPulsado", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(UC_MailFicheros))
 
     Public Custom Event ZBotonCancelarPulsado As RoutedEventHandler
         AddHandler(ByVal value As RoutedEventHandler)
-            Me.AddHandler(ZBotonCancelarPulsadoEventArgs, value)
+            Me.AddHandler(ZBotonCancelarPulsadoEvent, value)
         End AddHandler
 
         RemoveHandler(ByVal value As RoutedEventHandler)
-            Me.RemoveHandler(ZBotonCancelarPulsadoEventArgs, value)
+            Me.RemoveHandler(ZBotonCancelarPulsadoEvent, value)
         End RemoveHandler
 
         RaiseEvent(ByVal sender As Object, ByVal e As EventArgs)
@@ -93,19 +93,19 @@ Public Class UC_MailFicheros
     End Event
 
     Protected Sub ZOnZBotonCancelarPulsado()
-        Me.RaiseEvent(New RoutedEventArgs(ZBotonCancelarPulsadoEventArgs))
+        Me.RaiseEvent(New RoutedEventArgs(ZBotonCancelarPulsadoEvent))
     End Sub
 
-    Private Shared ReadOnly ZProcesoTaskTerminadoEventArgs As RoutedEvent =
+    Private Shared ReadOnly ZProcesoTaskTerminadoEvent As RoutedEvent =
         EventManager.RegisterRoutedEvent("ZProcesoTaskTerminado", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(UC_MailFicheros))
 
     Public Custom Event ZProcesoTaskTerminado As RoutedEventHandler
         AddHandler(ByVal value As RoutedEventHandler)
-            Me.AddHandler(ZProcesoTaskTerminadoEventArgs, value)
+            Me.AddHandler(ZProcesoTaskTerminadoEvent, value)
         End AddHandler
 
         RemoveHandler(ByVal value As RoutedEventHandler)
-            Me.RemoveHandler(ZProcesoTaskTerminadoEventArgs, value)
+            Me.RemoveHandler(ZProcesoTaskTerminadoEvent, value)
         End RemoveHandler
 
         RaiseEvent(ByVal sender As Object, ByVal e As EventArgs)
@@ -113,7 +113,7 @@ Public Class UC_MailFicheros
     End Event
 
     Protected Sub ZOnZProcesoTaskTerminado()
-        Me.RaiseEvent(New RoutedEventArgs(ZProcesoTaskTerminadoEventArgs))
+        Me.RaiseEvent(New RoutedEventArgs(ZProcesoTaskTerminadoEvent))
     End Sub
 
     ' $End UserControl Events
