@@ -140,11 +140,11 @@ Public Class LandavelSmtpHost
         Dim myValidationResult As New ValidationResult(True, Nothing)
 
         ' ---
-        Using myRazonSocialValidationRule As New LandavelSmtpHostEntidadValidationRule
+        Using mySmtpHostEntidadValidationRule As New LandavelSmtpHostEntidadValidationRule
             ' The copy of the entity is validated, not the object the caller passed in. After
             ' Dispose the field is Nothing, and the rule returns its own failed result for Nothing
             ' instead of throwing.
-            myValidationResult = myRazonSocialValidationRule.Validate(Me.campoSmtpHostEntidad, CultureInfo.CurrentCulture)
+            myValidationResult = mySmtpHostEntidadValidationRule.Validate(Me.campoSmtpHostEntidad, CultureInfo.CurrentCulture)
         End Using
 
         ' --

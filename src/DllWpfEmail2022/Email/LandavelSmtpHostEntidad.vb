@@ -430,10 +430,10 @@ Public Class LandavelSmtpHostEntidad
         Dim myValidationResult As New ValidationResult(True, Nothing)
 
         ' ---
-        Using myRazonSocialValidationRule As New LandavelSmtpHostEntidadValidationRule()
+        Using mySmtpHostEntidadValidationRule As New LandavelSmtpHostEntidadValidationRule()
             ' Unlike IsEmpty, the rule also checks the format of the address, the name and the
             ' host. It still ignores SmtpEnableSsl.
-            myValidationResult = myRazonSocialValidationRule.Validate(Me, CultureInfo.CurrentCulture)
+            myValidationResult = mySmtpHostEntidadValidationRule.Validate(Me, CultureInfo.CurrentCulture)
         End Using
 
         ' --
@@ -454,7 +454,7 @@ Public Class LandavelSmtpHostEntidad
 
 #Region " Dispose (bool) - Sobrecarga Patrón Dispose - Reset campos a su estado inicial "
     ''' <summary>
-    ''' Actualiza la Liberación de campoRazonSocialDto a su estado inicial 
+    ''' Actualiza la Liberación de los campos de LandavelSmtpHostEntidad a su estado inicial 
     ''' </summary>
     ''' <param name="paramQuienMeLLama"></param>
     Protected Overrides Sub Dispose(paramQuienMeLLama As Boolean)
