@@ -582,25 +582,25 @@ Public Class DirectorCQS
             Dim elAsuntoMensajeDestinoFinal As String = $"LANDAVEL32_Fichero [{0,5:N0}] de [{elTotalAEnviar,5:N0}] - {"Para el destinatario - Resumen de ficheros enviados"}"
             elMensajeEntidadEmailLeeme.Subject = elAsuntoMensajeDestinoFinal
             elMensajeEntidadEmailLeeme.Body = textoLeeme
-            Dim elMensaje22EmailLeeme As LandavelMensajeCorreo = New LandavelMensajeCorreo(elMensajeEntidadEmailLeeme)
+            Dim elMensajeEmailLeemeDestino As LandavelMensajeCorreo = New LandavelMensajeCorreo(elMensajeEntidadEmailLeeme)
             ' Sent synchronously after all file messages have finished, so the summary goes out
             ' last.
-            Dim elHiloUnicoEmailLeemeParaDestino As EnviarMensajeTask = New EnviarMensajeTask(Me.ElSevidorHostSmtp, elMensaje22EmailLeeme)
+            Dim elHiloUnicoEmailLeemeParaDestino As EnviarMensajeTask = New EnviarMensajeTask(Me.ElSevidorHostSmtp, elMensajeEmailLeemeDestino)
             elHiloUnicoEmailLeemeParaDestino.ExecuteTrabajo()
 
             '---------
             ' Le mandamos un email al remitente con el Leeme 
-            Dim elMensajeEntidadEmailLeeme2 As LandavelMensajeCorreoEntidad = LandavelMensajeCorreoEntidad.CreateNew
-            elMensajeEntidadEmailLeeme2.AddFrom(elRemitente)
+            Dim elMensajeEntidadEmailLeemeRemitente As LandavelMensajeCorreoEntidad = LandavelMensajeCorreoEntidad.CreateNew
+            elMensajeEntidadEmailLeemeRemitente.AddFrom(elRemitente)
             ' The sender receives the same summary text as the recipient, differing only in the
             ' subject.
-            elMensajeEntidadEmailLeeme2.AddTo(elRemitente)
-            Dim elAsuntoMensajeRemitente2 As String = $"LANDAVEL32_Fichero [{0,5:N0}] de [{elTotalAEnviar,5:N0}] - {"Para el remitente - Resumen de ficheros enviados"}"
-            elMensajeEntidadEmailLeeme2.Subject = elAsuntoMensajeRemitente2
-            elMensajeEntidadEmailLeeme2.Body = textoLeeme
-            Dim elMensaje2EmailLeeme2 As LandavelMensajeCorreo = New LandavelMensajeCorreo(elMensajeEntidadEmailLeeme2)
-            Dim elHiloUnicoEmailLeemeMensajeEntidadEmailLeeme2 As EnviarMensajeTask = New EnviarMensajeTask(Me.ElSevidorHostSmtp, elMensaje2EmailLeeme2)
-            elHiloUnicoEmailLeemeMensajeEntidadEmailLeeme2.ExecuteTrabajo()
+            elMensajeEntidadEmailLeemeRemitente.AddTo(elRemitente)
+            Dim elAsuntoMensajeRemitente As String = $"LANDAVEL32_Fichero [{0,5:N0}] de [{elTotalAEnviar,5:N0}] - {"Para el remitente - Resumen de ficheros enviados"}"
+            elMensajeEntidadEmailLeemeRemitente.Subject = elAsuntoMensajeRemitente
+            elMensajeEntidadEmailLeemeRemitente.Body = textoLeeme
+            Dim elMensajeEmailLeemeRemitente As LandavelMensajeCorreo = New LandavelMensajeCorreo(elMensajeEntidadEmailLeemeRemitente)
+            Dim elHiloUnicoEmailLeemeParaRemitente As EnviarMensajeTask = New EnviarMensajeTask(Me.ElSevidorHostSmtp, elMensajeEmailLeemeRemitente)
+            elHiloUnicoEmailLeemeParaRemitente.ExecuteTrabajo()
             '------------------
             ' PROCESO FINALIZADO EN EL HILO
             elMensaje = "Proceso terminado"
