@@ -158,7 +158,7 @@ Public Class PreparadorCQS
         Dim DeboComprimir As Boolean
 
         Dim mensajeProgress As String
-        Dim miStringBuilder As New IO.StringWriter
+        Dim miStringWriter As New IO.StringWriter
 
         'Info del proceso
         Using Writer As New IO.StringWriter
@@ -215,8 +215,8 @@ Public Class PreparadorCQS
         'Escribo en el fichero LOG
         LogProceso.WriteEntry(salidaCadena)
 
-        'Añado al StingBuilder
-        miStringBuilder.Write(salidaCadena)
+        'Añado al StringWriter
+        miStringWriter.Write(salidaCadena)
 
         'Progres Uno es a 0%
         campoPorcentajeTareaRealizada = 0
@@ -229,7 +229,7 @@ Public Class PreparadorCQS
             ResultadoCorrectoOk = True
             ' A new writer replaces the one holding the process description. The returned text
             ' therefore lists only the per-file steps, and the description reaches only the log.
-            miStringBuilder = New IO.StringWriter
+            miStringWriter = New IO.StringWriter
 
             For Each UnFichero As FileInfo In paramListaInicialFicheros
 
@@ -255,15 +255,15 @@ Public Class PreparadorCQS
                 ' Escribo en el fichero de LOG
                 LogProceso.WriteEntryInfo(mensajeProgress)
 
-                ' Añado al StringBUlder
-                miStringBuilder.WriteLine("Tratando el fichero [{0}]", UnFichero.Name)
+                ' Añado al StringWriter
+                miStringWriter.WriteLine("Tratando el fichero [{0}]", UnFichero.Name)
 
                 System.Threading.Thread.Sleep(25)
 
                 ' Comprobamos si es más grande que el limite
                 If UnFichero.Length > LIMITE_MEGAS Then
                     ' Es más grande y estoy obligado a partirlo
-                    miStringBuilder.WriteLine(" -- Se parte en trozos ")
+                    miStringWriter.WriteLine(" -- Se parte en trozos ")
 
                     ' The splitter writes its parts straight into ParaEnviar, with LIMITE_MEGAS as
                     ' the size limit. Using disposes it before the next file is handled.
@@ -282,12 +282,12 @@ Public Class PreparadorCQS
                         'Escribo en el fichero de LOG
                         LogProceso.WriteEntryInfo(mensajeProgress)
 
-                        For Each ficheroMulpart As FileInfo In PartirArchivo.ListaFicherosMultipart
-                            LogProceso.WriteEntry(" ---- [{0}]", ficheroMulpart.Name)
+                        For Each ficheroMultipart As FileInfo In PartirArchivo.ListaFicherosMultipart
+                            LogProceso.WriteEntry(" ---- [{0}]", ficheroMultipart.Name)
                         Next
 
-                        For Each ficheroMulpart As FileInfo In PartirArchivo.ListaFicherosMultipart
-                            miStringBuilder.WriteLine(" ---- [{0}]", ficheroMulpart.Name)
+                        For Each ficheroMultipart As FileInfo In PartirArchivo.ListaFicherosMultipart
+                            miStringWriter.WriteLine(" ---- [{0}]", ficheroMultipart.Name)
                         Next
 
                         System.Threading.Thread.Sleep(25)
@@ -328,7 +328,7 @@ Public Class PreparadorCQS
                     'Escribo en el fichero de LOG
                     LogProceso.WriteEntryInfo(mensajeProgress)
 
-                    miStringBuilder.WriteLine("-- Se copia en la carpeta para enviar ")
+                    miStringWriter.WriteLine("-- Se copia en la carpeta para enviar ")
 
                     System.Threading.Thread.Sleep(25)
                 End If
@@ -336,21 +336,21 @@ Public Class PreparadorCQS
             Next
 
             ' Reencarga los ficheros a enviar
-            Dim eficherosAEnviar As New List(Of FileInfo)
+            Dim ficherosAEnviar As New List(Of FileInfo)
 
             ' Step two reads ParaEnviar from disk, not the input list, so it also sees split parts
             ' and any file left there earlier. The list is complete before any zip is written, so
             ' the zips made below are never checked themselves.
-            For Each ficheroSalidorDe_ParaEnviar As FileInfo In paramDirectorioParaEnviarDI.EnumerateFiles
-                eficherosAEnviar.Add(ficheroSalidorDe_ParaEnviar)
+            For Each ficheroDeParaEnviar As FileInfo In paramDirectorioParaEnviarDI.EnumerateFiles
+                ficherosAEnviar.Add(ficheroDeParaEnviar)
             Next
 
             'Segundo PASo
             ' Step two goes on from step one's count, over the files in ParaEnviar, so the total is
             ' set again from them; split parts can make them more than the input files.
-            campoPorcentajeValor100x100Trabajo = campoPorcentajeTareaRealizada + eficherosAEnviar.Count
+            campoPorcentajeValor100x100Trabajo = campoPorcentajeTareaRealizada + ficherosAEnviar.Count
             ' Comprimir la información de los directorios que estan para comprimir
-            For Each ficheroOrigen As FileInfo In eficherosAEnviar
+            For Each ficheroOrigen As FileInfo In ficherosAEnviar
                 'Compruebo si se ha pedido cancelar
                 If Not MyBase.TokenCancelacion = Nothing Then
                     If MyBase.TokenCancelacion.IsCancellationRequested Then
@@ -373,8 +373,8 @@ Public Class PreparadorCQS
                 ' Escribo en el fichero de LOG
                 LogProceso.WriteEntryInfo(mensajeProgress)
 
-                ' Añado al StringBUlder
-                miStringBuilder.WriteLine("Comprobando si se comprime el fichero [{0}]", ficheroOrigen.Name)
+                ' Añado al StringWriter
+                miStringWriter.WriteLine("Comprobando si se comprime el fichero [{0}]", ficheroOrigen.Name)
                 System.Threading.Thread.Sleep(25)
 
                 'Para poder ENVIAR con GMAIL los ficheros que se marcan como virus se comprimen:
@@ -407,7 +407,7 @@ Public Class PreparadorCQS
                     'Escribo en el fichero de LOG
                     LogProceso.WriteEntryInfo(mensajeProgress)
 
-                    miStringBuilder.WriteLine("COMPRIMIENDO el fichero [{0}]", ficheroOrigen.Name)
+                    miStringWriter.WriteLine("COMPRIMIENDO el fichero [{0}]", ficheroOrigen.Name)
                     System.Threading.Thread.Sleep(25)
 
                     ' The zip container's name and folder come from
@@ -418,15 +418,15 @@ Public Class PreparadorCQS
 
                         'Cambio el nombre del zip
                         'Añado un Prefijo para identificar los ficheros ZIP que son los que se envían
-                        Dim NombreDelEponenteConPREFIJO As String = Zip.NombreFicheroDelContenedorZipFI.Name
-                        NombreDelEponenteConPREFIJO = $"{PREFIJO}{NombreDelEponenteConPREFIJO}"
+                        Dim NombreDelZipConPREFIJO As String = Zip.NombreFicheroDelContenedorZipFI.Name
+                        NombreDelZipConPREFIJO = $"{PREFIJO}{NombreDelZipConPREFIJO}"
 
-                        Dim RutaEponente As String = Zip.NombreFicheroDelContenedorZipFI.DirectoryName
-                        RutaEponente = UtilDirectorios.RutaAñadirAlFinalElCaracterDirectorySeparatorChar(RutaEponente)
+                        Dim RutaDelZip As String = Zip.NombreFicheroDelContenedorZipFI.DirectoryName
+                        RutaDelZip = UtilDirectorios.RutaAñadirAlFinalElCaracterDirectorySeparatorChar(RutaDelZip)
 
                         ' Built from the container's own folder, so the renamed zip stays beside
                         ' it.
-                        Dim ficheroOrigenCambioNombre As New FileInfo($"{RutaEponente}{NombreDelEponenteConPREFIJO}")
+                        Dim ficheroOrigenCambioNombre As New FileInfo($"{RutaDelZip}{NombreDelZipConPREFIJO}")
 
                         'Paso el contenedor zip a su nuevo nombre (le anado el PREFIJO al principio)
                         'No deberia tener problemas procediendo asi porque no existen ficheros de otro tipo en este directorio
@@ -445,17 +445,17 @@ Public Class PreparadorCQS
             Next
             ' Y el resultado final que sale en la pantalla
 
-            miStringBuilder.Flush()
-            ResultadoTexto = miStringBuilder.ToString()
+            miStringWriter.Flush()
+            ResultadoTexto = miStringWriter.ToString()
 
             ResultadoValidacion = New ValidationResult(ResultadoCorrectoOk, ResultadoTexto)
             Me.TaskStatus = TaskStatus.RanToCompletion
         Catch ex As Exception
-            miStringBuilder.WriteLine("ERROR")
-            miStringBuilder.WriteLine(ex.Message)
+            miStringWriter.WriteLine("ERROR")
+            miStringWriter.WriteLine(ex.Message)
             ResultadoCorrectoOk = False
-            miStringBuilder.Flush()
-            ResultadoTexto = miStringBuilder.ToString()
+            miStringWriter.Flush()
+            ResultadoTexto = miStringWriter.ToString()
             ResultadoValidacion = New System.Windows.Controls.ValidationResult(ResultadoCorrectoOk, ResultadoTexto)
             Me.TaskStatus = TaskStatus.Faulted
             Me.IsBusy = False
@@ -464,9 +464,9 @@ Public Class PreparadorCQS
 
             ' Runs on every exit, including the cancellation returns, so the writer and log are
             ' always closed and IsBusy ends False.
-            If miStringBuilder IsNot Nothing Then
-                miStringBuilder.Flush()
-                miStringBuilder.Close()
+            If miStringWriter IsNot Nothing Then
+                miStringWriter.Flush()
+                miStringWriter.Close()
             End If
 
             If LogProceso IsNot Nothing Then
