@@ -193,19 +193,19 @@ Public Class ZipFichero2021
         ByVal paramNombreDeFicheroQueSeComprimeFI As FileInfo)
         Try
 
-            Dim laRutaDelStringDelFicheroQueSeCompromeFI As String
-            Dim LaRutaDelFicheroQueSeCompromeZIPFI As FileInfo = Nothing
+            Dim laRutaDelFicheroZipString As String
+            Dim LaRutaDelFicheroZipFI As FileInfo = Nothing
 
             ' With a Nothing source the archive path stays Nothing too. The full overload then
             ' reports the missing source first.
             If (paramNombreDeFicheroQueSeComprimeFI IsNot Nothing) Then
                 ' Prepara el nombre de salida del fichero ZIP
-                laRutaDelStringDelFicheroQueSeCompromeFI = paramNombreDeFicheroQueSeComprimeFI.FullName
-                laRutaDelStringDelFicheroQueSeCompromeFI = Path.ChangeExtension(laRutaDelStringDelFicheroQueSeCompromeFI, "zip")
-                LaRutaDelFicheroQueSeCompromeZIPFI = New FileInfo(laRutaDelStringDelFicheroQueSeCompromeFI)
+                laRutaDelFicheroZipString = paramNombreDeFicheroQueSeComprimeFI.FullName
+                laRutaDelFicheroZipString = Path.ChangeExtension(laRutaDelFicheroZipString, "zip")
+                LaRutaDelFicheroZipFI = New FileInfo(laRutaDelFicheroZipString)
             End If
 
-            Me.Comprimir(paramNombreDeFicheroQueSeComprimeFI, LaRutaDelFicheroQueSeCompromeZIPFI, Nothing)
+            Me.Comprimir(paramNombreDeFicheroQueSeComprimeFI, LaRutaDelFicheroZipFI, Nothing)
         Catch ex As Exception 'Capturo las excepciones lanzadas en este main y las relanzo
             'Desde a función que me llama me preocupo escribo a pantalla
             Throw
@@ -329,15 +329,15 @@ Public Class ZipFichero2021
         Try
             ' Prepara la salida de la descompresion
             Dim LaRutaDondeSeDescomprimeString As String = paramNombreDeFicheroDelContenedorZipFI.DirectoryName
-            Dim camibioParaObetenerElLugarDondeSeDescomprimeString As String = Path.GetFileNameWithoutExtension(paramNombreDeFicheroDelContenedorZipFI.FullName) 'El nombre de la carpeta será el del fichero ZIP
-            LaRutaDondeSeDescomprimeString = Path.Combine(LaRutaDondeSeDescomprimeString, camibioParaObetenerElLugarDondeSeDescomprimeString)
+            Dim elNombreDeLaCarpetaString As String = Path.GetFileNameWithoutExtension(paramNombreDeFicheroDelContenedorZipFI.FullName) 'El nombre de la carpeta será el del fichero ZIP
+            LaRutaDondeSeDescomprimeString = Path.Combine(LaRutaDondeSeDescomprimeString, elNombreDeLaCarpetaString)
             ' Normalises separators and forces a trailing one so the folder path has a single
             ' form.
             LaRutaDondeSeDescomprimeString = LaRutaDondeSeDescomprimeString.Replace(Path.AltDirectorySeparatorChar, Path.DirectorySeparatorChar)
             If (Not LaRutaDondeSeDescomprimeString.EndsWith(Path.DirectorySeparatorChar)) Then LaRutaDondeSeDescomprimeString = LaRutaDondeSeDescomprimeString & Path.DirectorySeparatorChar
-            Dim LaRutaEnLaQueSeVaAdesComprimirFI As New DirectoryInfo(LaRutaDondeSeDescomprimeString)
+            Dim LaRutaEnLaQueSeVaADescomprimirDI As New DirectoryInfo(LaRutaDondeSeDescomprimeString)
 
-            Me.Descomprimir(paramNombreDeFicheroDelContenedorZipFI, LaRutaEnLaQueSeVaAdesComprimirFI)
+            Me.Descomprimir(paramNombreDeFicheroDelContenedorZipFI, LaRutaEnLaQueSeVaADescomprimirDI)
 
         Catch ex As Exception 'Capturo las excepciones lanzadas en este main y las relanzo
             'Desde a función que me llama me preocupo escribo a pantalla
